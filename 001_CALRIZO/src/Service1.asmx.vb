@@ -9,7 +9,7 @@ Imports System.Web.Services.Protocols
 ''' Web service that stores one trade per call. Its namespace identifies the service in its SOAP
 ''' messages.
 ''' </summary>
-<System.Web.Services.WebService(Namespace:="http://www.publisher.example/CALRIZO/Service1")> _
+<System.Web.Services.WebService(Namespace:="http://www.lorsarex.co.jp/dotnet_book/webservices/")> _
 Public Class Service1
     Inherits System.Web.Services.WebService
 

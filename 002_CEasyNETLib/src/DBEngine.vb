@@ -300,9 +300,11 @@ Public Class DBEngine
             writer.WriteEndElement()
             writer.WriteEndDocument()
             writer.Close()
+            Return True
         Catch
             WriteOutputLog("登録=失敗:[接続情報保存用のXMLへの書き込みに失敗しました]", 1)
         End Try
+        Return False
     End Function
 
     Public Sub SetupConnectionData()
@@ -905,7 +907,7 @@ Public Class DBEngine
             ' other code holds number 1 open, this open fails. LockReadWrite also keeps other
             ' writers out. Any failure drops the line without notice, because the empty Catch
             ' swallows it.
-            FileOpen(1, logFile, OpenMode.Append, OpenAccess.Write, OpenShare.LockReadWrite)
+            FileOpen(1, logFile, OpenMode.Binary, OpenAccess.Write, OpenShare.LockReadWrite)
             Seek(1, FileLen(logFile) + 1)
             FilePut(1, Format(Now(), "yyyy/MM/dd HH:mm:ss") & "," & text & Microsoft.VisualBasic.ControlChars.Cr & Microsoft.VisualBasic.ControlChars.Lf)
             FileClose(1)

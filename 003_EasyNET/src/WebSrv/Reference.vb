@@ -26,7 +26,7 @@ Namespace WebSrv
         ''' out.
         ''' </summary>
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://www.lorsarex.co.jp/dotnet_book/webservices/UploadTrade", RequestNamespace:="http://www.lorsarex.co.jp/dotnet_book/webservices/", ResponseNamespace:="http://www.lorsarex.co.jp/dotnet_book/webservices/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
-        Public Function UploadTrade(<System.Xml.Serialization.XmlElementAttribute(IsNullable:=true)> ByVal Trade As Trade) As String
+        Public Function UploadTrade(<System.Xml.Serialization.XmlElementAttribute("dataTrade", IsNullable:=true)> ByVal Trade As Trade) As String
             ' Invoke blocks until the reply arrives and throws on a SOAP fault or transport error.
             ' The first result is the returned string.
             Dim results() As Object = Me.Invoke("UploadTrade", New Object() {Trade})
