@@ -1,14 +1,14 @@
 ''' <summary>
 ''' These classes define the XML shape of the trade request.
 ''' </summary>
-<System.Xml.Serialization.XmlRoot(Namespace:="http://www.lorsarex.co.jp/dotnet_book/webservices/", IsNullable:=False)> _
+<System.Xml.Serialization.XmlRoot(IsNullable:=False)> _
 Public Class TradePaymentLog
     Public PaymentNo As Single
     Public PaymentArea As String
     Public PaymentPrice As Single
 End Class
 
-<System.Xml.Serialization.XmlRoot(Namespace:="http://www.lorsarex.co.jp/dotnet_book/webservices/", IsNullable:=False)> _
+<System.Xml.Serialization.XmlRoot(IsNullable:=False)> _
 Public Class TradeLog
     ''' <summary>
     ''' Unlike BusinessDate, this keeps its time, and UploadTrade writes both the date and the time.
@@ -18,7 +18,7 @@ Public Class TradeLog
     Public Price As Price
 End Class
 
-<System.Xml.Serialization.XmlRoot(Namespace:="http://www.lorsarex.co.jp/dotnet_book/webservices/", IsNullable:=False)> _
+<System.Xml.Serialization.XmlRoot(IsNullable:=False)> _
 Public Class Price
     Public SalesPrice As Single
     Public OutTaxPrice As Single
@@ -27,7 +27,7 @@ Public Class Price
 End Class
 
 
-<System.Xml.Serialization.XmlRoot(Namespace:="http://www.lorsarex.co.jp/dotnet_book/webservices/", IsNullable:=False)> _
+<System.Xml.Serialization.XmlRoot(IsNullable:=False)> _
 Public Class TradeLineItemLog
     Public LineItemNo As Single
     Public ItemCode As String
@@ -38,7 +38,7 @@ Public Class TradeLineItemLog
     Public MiddleGroupCode As String
 End Class
 
-<System.Xml.Serialization.XmlRoot(Namespace:="http://www.lorsarex.co.jp/dotnet_book/webservices/", IsNullable:=False)> _
+<System.Xml.Serialization.XmlRoot(IsNullable:=False)> _
 Public Class Trade
     Public StoreCode As String
     ''' <summary>
