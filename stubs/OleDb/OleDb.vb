@@ -6,6 +6,24 @@ Imports System.Data.Odbc
 
 Namespace System.Data.OleDb
 
+    Friend Module OdbcRelay
+        ''' <summary>Runs an ODBC call; its error comes back as an OleDbException.</summary>
+        Friend Function Relay(Of T)(ByVal odbcCall As Func(Of T)) As T
+            Try
+                Return odbcCall()
+            Catch ex As OdbcException
+                Throw New OleDbException(ex)
+            End Try
+        End Function
+
+        Friend Sub Relay(ByVal odbcCall As Action)
+            Relay(Function()
+                      odbcCall()
+                      Return 0
+                  End Function)
+        End Sub
+    End Module
+
     Public Class OleDbConnection
         Friend ReadOnly Inner As New OdbcConnection
 
@@ -23,11 +41,7 @@ Namespace System.Data.OleDb
         End Property
 
         Public Sub Open()
-            Try
-                Inner.Open()
-            Catch ex As OdbcException
-                Throw New OleDbException(ex)
-            End Try
+            Relay(Sub() Inner.Open())
         End Sub
 
         Public Sub Close()
@@ -35,11 +49,7 @@ Namespace System.Data.OleDb
         End Sub
 
         Public Function BeginTransaction() As OleDbTransaction
-            Try
-                Return New OleDbTransaction(Inner.BeginTransaction())
-            Catch ex As OdbcException
-                Throw New OleDbException(ex)
-            End Try
+            Return Relay(Function() New OleDbTransaction(Inner.BeginTransaction()))
         End Function
     End Class
 
@@ -51,19 +61,11 @@ Namespace System.Data.OleDb
         End Sub
 
         Public Sub Commit()
-            Try
-                Inner.Commit()
-            Catch ex As OdbcException
-                Throw New OleDbException(ex)
-            End Try
+            Relay(Sub() Inner.Commit())
         End Sub
 
         Public Sub Rollback()
-            Try
-                Inner.Rollback()
-            Catch ex As OdbcException
-                Throw New OleDbException(ex)
-            End Try
+            Relay(Sub() Inner.Rollback())
         End Sub
     End Class
 
@@ -81,19 +83,11 @@ Namespace System.Data.OleDb
         End Property
 
         Public Function ExecuteNonQuery() As Integer
-            Try
-                Return inner.ExecuteNonQuery()
-            Catch ex As OdbcException
-                Throw New OleDbException(ex)
-            End Try
+            Return Relay(Function() inner.ExecuteNonQuery())
         End Function
 
         Public Function ExecuteReader() As OleDbDataReader
-            Try
-                Return New OleDbDataReader(inner.ExecuteReader())
-            Catch ex As OdbcException
-                Throw New OleDbException(ex)
-            End Try
+            Return Relay(Function() New OleDbDataReader(inner.ExecuteReader()))
         End Function
     End Class
 
@@ -105,11 +99,7 @@ Namespace System.Data.OleDb
         End Sub
 
         Public Function Read() As Boolean
-            Try
-                Return inner.Read()
-            Catch ex As OdbcException
-                Throw New OleDbException(ex)
-            End Try
+            Return Relay(Function() inner.Read())
         End Function
 
         Public Sub Close()
