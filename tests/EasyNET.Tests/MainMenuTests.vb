@@ -8,11 +8,14 @@ Public Class MainMenuTests
             frm.btnMenu3.Focus()
             Pump()
             Assert.StartsWith("ブラウザ機能を利用して", frm.lblNote.Text)
+            ' Paint draws the caption of this button as the title (0 draws "DEMO").
+            Assert.Equal(3, Field(frm, "focusMenuNumber"))
             frm.btnMenu5.Focus()
             Pump()
             Assert.StartsWith("センター側の指定位置より", frm.lblNote.Text)
             frm.btnMenu5.GetType().GetMethod("OnMouseLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm.btnMenu5, {EventArgs.Empty})
             Assert.Equal("左側のメニューより" & vbCrLf & "動作を選択してください。", frm.lblNote.Text)
+            Assert.Equal(0, Field(frm, "focusMenuNumber"))
         End Using
     End Sub
 
