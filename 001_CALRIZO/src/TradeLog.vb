@@ -47,9 +47,10 @@ Public Class Trade
     <System.Xml.Serialization.XmlElement(DataType:="date")> _
     Public BusinessDate As Date
     ''' <summary>
-    ''' Numeric fields are Single, and they reach the database as the text CType gives them.
+    ''' Numeric fields reach the database as the text CType gives them. TradeNumber is Long, so
+    ''' every digit of the number is kept; the other numeric fields are Single.
     ''' </summary>
-    Public TradeNumber As Single
+    Public TradeNumber As Long
     Public TradeLog As TradeLog
     ''' <summary>
     ''' Repeated elements sit directly under Trade with no wrapping element, and each one becomes

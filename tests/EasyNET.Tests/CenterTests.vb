@@ -14,7 +14,7 @@ Public Class CenterTests
     End Function
 
     ' A SOAP 1.1 request written from the service's WSDL and posted to the hosted page stores the
-    ' trade, its two line items and its two payments.
+    ' trade, its two line items and its two payments, under every digit of its eight-digit number.
     <Fact>
     Sub UploadTradeStoresEveryRow()
         EmptyCenter()
@@ -22,7 +22,7 @@ Public Class CenterTests
         Dim item As String = "<TradeLineItemLog><LineItemNo>{0}</LineItemNo><ItemCode>{1}</ItemCode><Quantity>1</Quantity><SalesPrice>{2}</SalesPrice><TaxArea>{3}</TaxArea><LargeGroupCode>10</LargeGroupCode><MiddleGroupCode>1010</MiddleGroupCode></TradeLineItemLog>"
         Dim payment As String = "<TradePaymentLog><PaymentNo>{0}</PaymentNo><PaymentArea>{1}</PaymentArea><PaymentPrice>{2}</PaymentPrice></TradePaymentLog>"
         Dim body As String = "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body>" &
-            "<UploadTrade xmlns=""" & ns & """><dataTrade><StoreCode>0001001</StoreCode><BusinessDate>2026-03-07</BusinessDate><TradeNumber>12</TradeNumber>" &
+            "<UploadTrade xmlns=""" & ns & """><dataTrade><StoreCode>0001001</StoreCode><BusinessDate>2026-03-07</BusinessDate><TradeNumber>20000001</TradeNumber>" &
             "<TradeLog><TradeDateTime>2026-03-07T13:05:09</TradeDateTime><SalesQuantity>2</SalesQuantity><Price><SalesPrice>238</SalesPrice><OutTaxPrice>10</OutTaxPrice><InTaxPrice>8</InTaxPrice><SubPrice>228</SubPrice></Price></TradeLog>" &
             String.Format(item, 1, "1010001", 120, 1) & String.Format(item, 2, "1010003", 108, 2) &
             String.Format(payment, 1, "20", 100) & String.Format(payment, 2, "01", 138) &
@@ -33,9 +33,9 @@ Public Class CenterTests
         Dim answer As String = client.UploadString("http://localhost/CALRIZO/Service.asmx", body)
         Assert.Contains("UploadTradeResponse", answer)
 
-        Assert.Equal("2026-03-07 12 2026-03-07 13:05:09 238 2 10 8 228", Rows("Select BusinessDate||' '||TradeNumber||' '||TradeDateTime||' '||SalesPrice||' '||SalesQuantity||' '||OutTaxPrice||' '||InTaxPrice||' '||SubPrice From TradeLog"))
-        Assert.Equal("1 1010001 1010 10 120 1 1;2 1010003 1010 10 108 1 2", Rows("Select string_agg(LineItemNo||' '||ItemCode||' '||MiddleGroupCode||' '||LargeGroupCode||' '||SalesPrice||' '||Quantity||' '||TaxArea, ';' Order by LineItemNo) From TradeLineItemLog Where TradeNumber=12"))
-        Assert.Equal("1 20 100;2 01 138", Rows("Select string_agg(PaymentNo||' '||PaymentArea||' '||PaymentPrice, ';' Order by PaymentNo) From TradePaymentLog Where TradeNumber=12"))
+        Assert.Equal("2026-03-07 20000001 2026-03-07 13:05:09 238 2 10 8 228", Rows("Select BusinessDate||' '||TradeNumber||' '||TradeDateTime||' '||SalesPrice||' '||SalesQuantity||' '||OutTaxPrice||' '||InTaxPrice||' '||SubPrice From TradeLog"))
+        Assert.Equal("1 1010001 1010 10 120 1 1;2 1010003 1010 10 108 1 2", Rows("Select string_agg(LineItemNo||' '||ItemCode||' '||MiddleGroupCode||' '||LargeGroupCode||' '||SalesPrice||' '||Quantity||' '||TaxArea, ';' Order by LineItemNo) From TradeLineItemLog Where TradeNumber=20000001"))
+        Assert.Equal("1 20 100;2 01 138", Rows("Select string_agg(PaymentNo||' '||PaymentArea||' '||PaymentPrice, ';' Order by PaymentNo) From TradePaymentLog Where TradeNumber=20000001"))
     End Sub
 
     ' A trade that fails part-way (its second line item is missing) leaves no row, and the first

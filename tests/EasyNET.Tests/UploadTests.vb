@@ -40,7 +40,8 @@ Public Class UploadTests
 
     ' E9 and the failure path: with an unreachable center typed in the URL box, the upload fails,
     ' the status click shows the error, nothing is stored and the key stays; with the center typed
-    ' back, the timer's check sends the backlog.
+    ' back, the timer's check sends the backlog (renumbered here to eight digits, all of which the
+    ' center and the key keep).
     <Fact>
     Sub UnreachableCenterKeepsTheBacklog()
         SalesTests.WithSales(Sub(frm)
@@ -58,13 +59,16 @@ Public Class UploadTests
                                  Assert.Equal("", Sql("demo01", CENTER_TRADES))
                                  Assert.Equal("", SentKey())
 
+                                 For Each table As String In {"TradeLog", "TradeLineItemLog", "TradePaymentLog"}
+                                     Sql("easynet", "Update " & table & " Set TradeNumber=20000001")
+                                 Next
                                  TypeCenter(frm, "localhost")
                                  ' The check runs on the 180th tick of the screen's one-second timer.
                                  Dim webTrade As Object = Field(frm, "webTrade")
                                  webTrade.GetType().GetField("timeCounter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(webTrade, 178)
                                  Assert.True(Status(frm, "センターへのデータ転送完了"), frm.lblStatus2.Text)
-                                 Assert.Equal("1:130", Sql("demo01", CENTER_TRADES))
-                                 Assert.Equal(Today.ToString("yyyy/MM/dd") & " 1", SentKey())
+                                 Assert.Equal("20000001:130", Sql("demo01", CENTER_TRADES))
+                                 Assert.Equal(Today.ToString("yyyy/MM/dd") & " 20000001", SentKey())
                              End Sub)
     End Sub
 End Class

@@ -73,7 +73,7 @@ Namespace WebSrv
         <System.Xml.Serialization.XmlElementAttribute(DataType:="date")>  _
         Public BusinessDate As Date
         
-        Public TradeNumber As Single
+        Public TradeNumber As Long
         
         Public TradeLog As TradeLog
         
