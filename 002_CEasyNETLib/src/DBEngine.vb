@@ -81,6 +81,7 @@ Public Class DBEngine
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If
+            FreeMyClass()
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -204,6 +205,8 @@ Public Class DBEngine
         WriteOutputLog("切断=SQL:Close", 2)
         oleCnt(connectId - 1).Close()
         oleCnt(connectId - 1) = Nothing
+        ' Close rolls back the open transaction, so its slot is freed for the next Connect here.
+        oleTran(connectId - 1) = Nothing         'トランザクション解放
         WriteOutputLog("切断=成功:[" & connectId.ToString & "]", 3)
         Return True
     End Function
@@ -221,9 +224,10 @@ Public Class DBEngine
     End Function
 
     Public Sub ResetConnectionData(Optional ByVal connectionOnly As Boolean = True)
+        Dim reader As XmlTextReader = Nothing
         Try
             If Dir(GetAppDir() & "DBConect.xml", FileAttribute.Normal) <> "" Then
-                Dim reader As XmlTextReader = New XmlTextReader(GetAppDir() & "DBConect.xml")
+                reader = New XmlTextReader(GetAppDir() & "DBConect.xml")
                 ' With no resolver, external DTDs and entities named in the file are not fetched.
                 reader.XmlResolver = Nothing
                 reader.MoveToContent()
@@ -251,6 +255,7 @@ Public Class DBEngine
                 Exit Sub
             End If
         Catch
+            If Not reader Is Nothing Then reader.Close()
             ' When called from the constructor, logLevel is still 0 at this point, so this message
             ' is not written.
             WriteOutputLog("読込=失敗:[接続情報保存用のXMLからの読み込みに失敗しました]", 1)
@@ -425,6 +430,8 @@ Public Class DBEngine
         Catch ex As Exception
             WriteOutputLog("取得=失敗:[エラー原因不明]", 1)
         End Try
+        ' Frees the slot when the query throws, so a failed query does not use up a result set.
+        oleRCmd(i) = Nothing
         Return 0
     End Function
 
@@ -865,10 +872,12 @@ Public Class DBEngine
         Dim i As Integer
 
         For i = 0 To MAX_CONNECTION - 1
-            ' Only drops the references; neither Close nor Rollback is called.
+            ' Only drops the references: closing each connection below rolls back its
+            ' transaction and ends its readers.
             If Not oleTran(i) Is Nothing Then oleTran(i) = Nothing
         Next
         For i = 0 To MAX_CONNECTION - 1
+            If Not oleCnt(i) Is Nothing Then oleCnt(i).Close()
             If Not oleCnt(i) Is Nothing Then oleCnt(i) = Nothing
         Next
         For i = 0 To MAX_RESULT - 1

@@ -124,7 +124,8 @@ Public Class LibraryTests
         Assert.Equal("指定の結果セットIDは現在､開かれていません。", db.GetErrorString())
     End Sub
 
-    ' L3: a bad statement or a failed count reports the database's error.
+    ' L3: a bad statement or a failed count reports the database's error; the failed count's
+    ' result id is free again.
     <Fact>
     Sub FailedStatementsTellTheError()
         Dim db As DBEngine = Engine()
@@ -133,6 +134,7 @@ Public Class LibraryTests
         Assert.StartsWith("実行=失敗:[", db.GetErrorString())
         Assert.Contains("42P01", db.GetErrorString())
         Assert.Equal(-1L, db.CountRecord(id, "NoSuchTable"))
+        Assert.Equal(1S, db.ResultSQL(id, "Select 1"))
         Assert.False(db.ExecuteSQL(2, "Select 1"))
         Assert.Equal("指定の接続IDは現在､接続されていません。", db.GetErrorString())
     End Sub
@@ -153,7 +155,8 @@ Public Class LibraryTests
         Assert.Equal(4L, db.GetValueInt64(4, 0))
     End Sub
 
-    ' L4: a rolled-back insert leaves no row, a committed one stays; no transaction, no commit.
+    ' L4: a rolled-back insert leaves no row, a committed one stays; no transaction, no commit. A
+    ' cut-off ends its connection's transaction, and the next connection in that slot starts its own.
     <Fact>
     Sub Transactions()
         Dim db As DBEngine = Engine()
@@ -170,6 +173,13 @@ Public Class LibraryTests
         Assert.Equal(1L, db.CountRecord(id, "T"))
         Assert.False(db.CommitTran(id))
         Assert.Equal("指定のトランザクションは現在､開始されていません。", db.GetErrorString())
+        Assert.True(db.BeginTran(id))
+        db.Cutoff(id)
+        id = db.Connect()
+        Assert.True(db.BeginTran(id))
+        Assert.True(db.ExecuteSQL(id, "Create Temp Table T (Code varchar(5))"))
+        Assert.True(db.RollbackTran(id))
+        Assert.Equal(-1L, db.CountRecord(id, "T"))
     End Sub
 
     ' L5: literals: quotes doubled, dates quoted by form for this kind, numbers as they are.
