@@ -74,13 +74,14 @@ Public Class WebServiceTrade
 	''' </summary>
 	Public Sub New()
 		'前回キーを読込
+		Dim reader As XmlTextReader = Nothing
 		Try
 			' Any read or parse failure is swallowed. The key then stays at 1900/1/1 and 0,
 			' which selects every TradeLog row for sending.
 			If Dir(GetAppDir() & "TradeSend.xml") <> "" Then
 
 				'XML定義取込
-				Dim reader As New XmlTextReader(GetAppDir() & "TradeSend.xml")
+				reader = New XmlTextReader(GetAppDir() & "TradeSend.xml")
 				'外部エンティティを解決しない
 				reader.XmlResolver = Nothing
 				reader.MoveToContent()
@@ -96,7 +97,7 @@ Public Class WebServiceTrade
 			End If
 
 		Catch
-
+			If Not reader Is Nothing Then reader.Close()
 		End Try
 
 		'店舗コード

@@ -34,6 +34,7 @@ Partial Public Class frmMain
         ' ShowDialog blocks until the sales form closes. When this form is activated again, its
         ' Activated handler resets the menu to 0.
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     ''' <summary>
@@ -299,5 +300,11 @@ Partial Public Class frmMain
             Case Else
                 g.DrawString("DEMO", fontInfo, frontBrush, 200, 45)
         End Select
+
+        gradientBrush.Dispose()
+        fontTitle.Dispose()
+        fontInfo.Dispose()
+        backBrush.Dispose()
+        frontBrush.Dispose()
     End Sub
 End Class

@@ -173,9 +173,9 @@ Public Class frmSales
 
         iCount = db.CountRecord("LargeGroupMaster", "")
         scrItem.Minimum = 0
-        ' Each scroll step moves one row of three buttons. For example, 11 records give CInt(10 /
-        ' 3) = 3, and 0 records give 0.
-        scrItem.Maximum = CInt((iCount - 1) / 3)
+        ' Each scroll step moves one row of three buttons, and Maximum is the last row. For
+        ' example, 9 records give 8 \ 3 = 2, 11 records give 10 \ 3 = 3, and 0 records give 0.
+        scrItem.Maximum = CInt((iCount - 1) \ 3)
         scrItem.Value = 0
         Call LGroupRead(1, 9)
 
@@ -239,7 +239,7 @@ Public Class frmSales
 
         iCount = db.CountRecord("MiddleGroupMaster", "LargeGroupCode=" & db.CvFld(btnLGroup.Tag))
         scrItem.Minimum = 0
-        scrItem.Maximum = CInt((iCount - 1) / 3)
+        scrItem.Maximum = CInt((iCount - 1) \ 3)
         scrItem.Value = 0
         Call MGroupRead(1, 9)
 
@@ -297,7 +297,7 @@ Public Class frmSales
 
         iCount = db.CountRecord("ItemMaster", "MiddleGroupCode=" & db.CvFld(btnMGroup.Tag))
         scrItem.Minimum = 0
-        scrItem.Maximum = CInt((iCount - 1) / 3)
+        scrItem.Maximum = CInt((iCount - 1) \ 3)
         scrItem.Value = 0
         Call ItemRead(1, 9)
 
@@ -698,6 +698,7 @@ TradeWriteError:
             If dataTrade.price - paymentTotal <= 0 Then Call TradeWrite()
         End If
 
+        dlgPayment.Dispose()
         dlgPayment = Nothing
 
     End Sub
@@ -794,5 +795,14 @@ TradeWriteError:
             g.DrawString(Format(dataTrade.subPrice, "###,###,##0") & " 円", brushFont2, brushTitle, 540, 70, stringFormat)
         End If
 
+        brushFont1.Dispose()
+        brushFont2.Dispose()
+        brushFont3.Dispose()
+        brushFont4.Dispose()
+        p.Dispose()
+        brushTitle.Dispose()
+        gBrush.Dispose()
+        brush.Dispose()
+        stringFormat.Dispose()
     End Sub
 End Class
