@@ -877,8 +877,10 @@ Public Class DBEngine
             If Not oleTran(i) Is Nothing Then oleTran(i) = Nothing
         Next
         For i = 0 To MAX_CONNECTION - 1
-            If Not oleCnt(i) Is Nothing Then oleCnt(i).Close()
-            If Not oleCnt(i) Is Nothing Then oleCnt(i) = Nothing
+            If Not oleCnt(i) Is Nothing Then
+                oleCnt(i).Close()
+                oleCnt(i) = Nothing
+            End If
         Next
         For i = 0 To MAX_RESULT - 1
             If Not oleRCmd(i) Is Nothing Then oleRCmd(i) = Nothing
