@@ -300,14 +300,14 @@ Public Class WebServiceTrade
 #Region "構造体 補助"
 
 	Protected Sub WebServiceClient()
-		Dim oListener As New EasyNET.WebSrv.Service
+		Dim proxy As New EasyNET.WebSrv.Service
 		Dim trade As New EasyNET.WebSrv.Trade
-		Dim knv As New CEasyNETLib.DBEngine
+		Dim dbEngine As New CEasyNETLib.DBEngine
 		Dim connectId As Short = 0
 		Dim nowId As Short = 0
 
 		'URL書き込み
-		oListener.Url = CenterURL
+		proxy.Url = CenterURL
 
 		' CenterURL is copied before this Try, so a change applies only from the next run.
 		' This path uses DBEngine directly, so a database error becomes an exception ending in
@@ -315,9 +315,9 @@ Public Class WebServiceTrade
 		Try
 			'DBオープン/リード
 			'-----------------_
-			connectId = knv.Connect
+			connectId = dbEngine.Connect
 			If connectId = 0 Then
-				Throw New Exception("データベース接続失敗" & vbCr & "------------------------" & vbCr & knv.GetErrorString)
+				Throw New Exception("データベース接続失敗" & vbCr & "------------------------" & vbCr & dbEngine.GetErrorString)
 			End If
 
 			'リードカーソルオープン
@@ -326,84 +326,84 @@ Public Class WebServiceTrade
 				' the key must advance before the next pass or the same trade repeats. An
 				' empty result ends the loop with nowId still open, and the cleanup below
 				' closes it.
-				nowId = knv.ResultSQL(connectId, "Select * From TradeLog Where (BusinessDate=" & knv.CvFld(connectId, LastBusinessDate, 1) & " And TradeNumber>" & knv.CvFld(connectId, LastTradeNum) & ") Or (BusinessDate>" & knv.CvFld(connectId, LastBusinessDate, 3) & ") Order by BusinessDate,TradeNumber")
+				nowId = dbEngine.ResultSQL(connectId, "Select * From TradeLog Where (BusinessDate=" & dbEngine.CvFld(connectId, LastBusinessDate, 1) & " And TradeNumber>" & dbEngine.CvFld(connectId, LastTradeNum) & ") Or (BusinessDate>" & dbEngine.CvFld(connectId, LastBusinessDate, 3) & ") Order by BusinessDate,TradeNumber")
 				If nowId = 0 Then
-					Throw New Exception("データベース読込失敗" & vbCr & "------------------------" & vbCr & knv.GetErrorString)
+					Throw New Exception("データベース読込失敗" & vbCr & "------------------------" & vbCr & dbEngine.GetErrorString)
 				End If
 
 				'レコード解析
 				'-----------------
-				If knv.MoveNext(nowId) = False Then
+				If dbEngine.MoveNext(nowId) = False Then
 					Exit Do
 				End If
 				trade.StoreCode = StoreCode
 				' Because of Select *, these column numbers depend on the TradeLog column
 				' order.
-				trade.BusinessDate = knv.GetValueDate(nowId, 0, False)
-				trade.TradeNumber = knv.GetValueInt64(nowId, 1, False)
+				trade.BusinessDate = dbEngine.GetValueDate(nowId, 0, False)
+				trade.TradeNumber = dbEngine.GetValueInt64(nowId, 1, False)
 				trade.TradeLog = New EasyNET.WebSrv.TradeLog
-				trade.TradeLog.TradeDateTime = knv.GetValueDate(nowId, 2, False)
+				trade.TradeLog.TradeDateTime = dbEngine.GetValueDate(nowId, 2, False)
 				trade.TradeLog.Price = New EasyNET.WebSrv.Price
-				trade.TradeLog.Price.SalesPrice = knv.GetValueInt64(nowId, 3, False)
-				trade.TradeLog.SalesQuantity = knv.GetValueInt64(nowId, 4, False)
-				trade.TradeLog.Price.OutTaxPrice = knv.GetValueInt64(nowId, 5, False)
-				trade.TradeLog.Price.InTaxPrice = knv.GetValueInt64(nowId, 6, False)
-				trade.TradeLog.Price.SubPrice = knv.GetValueInt64(nowId, 7, False)
-				knv.ResultClose(nowId)
+				trade.TradeLog.Price.SalesPrice = dbEngine.GetValueInt64(nowId, 3, False)
+				trade.TradeLog.SalesQuantity = dbEngine.GetValueInt64(nowId, 4, False)
+				trade.TradeLog.Price.OutTaxPrice = dbEngine.GetValueInt64(nowId, 5, False)
+				trade.TradeLog.Price.InTaxPrice = dbEngine.GetValueInt64(nowId, 6, False)
+				trade.TradeLog.Price.SubPrice = dbEngine.GetValueInt64(nowId, 7, False)
+				dbEngine.ResultClose(nowId)
 
 				'情報行書き込み
 				'-----------------_
-				nowId = knv.ResultSQL(connectId, "Select * From TradeLineItemLog Where BusinessDate=" & knv.CvFld(connectId, trade.BusinessDate, 1) & " And TradeNumber=" & knv.CvFld(connectId, trade.TradeNumber) & " Order by LineItemNo")
+				nowId = dbEngine.ResultSQL(connectId, "Select * From TradeLineItemLog Where BusinessDate=" & dbEngine.CvFld(connectId, trade.BusinessDate, 1) & " And TradeNumber=" & dbEngine.CvFld(connectId, trade.TradeNumber) & " Order by LineItemNo")
 				If nowId = 0 Then
-					Throw New Exception("データベース読込失敗" & vbCr & "------------------------" & vbCr & knv.GetErrorString)
+					Throw New Exception("データベース読込失敗" & vbCr & "------------------------" & vbCr & dbEngine.GetErrorString)
 				End If
 				' Each row grows the array by one and fills the element just below the new
 				' upper bound.
 				ReDim trade.TradeLineItemLog(0)
-				Do While knv.MoveNext(nowId)
+				Do While dbEngine.MoveNext(nowId)
 
 					'配列拡張
 					ReDim Preserve trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) + 1)
 
 					'データ代入
 					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1) = New EasyNET.WebSrv.TradeLineItemLog
-					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).LineItemNo = knv.GetValueInt64(nowId, 2, False)
-					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).ItemCode = knv.GetValueText(nowId, 3, False)
-					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).MiddleGroupCode = knv.GetValueText(nowId, 4, False)
-					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).LargeGroupCode = knv.GetValueText(nowId, 5, False)
-					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).SalesPrice = knv.GetValueInt64(nowId, 6, False)
-					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).Quantity = knv.GetValueInt64(nowId, 7, False)
-					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).TaxArea = knv.GetValueText(nowId, 8, False)
+					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).LineItemNo = dbEngine.GetValueInt64(nowId, 2, False)
+					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).ItemCode = dbEngine.GetValueText(nowId, 3, False)
+					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).MiddleGroupCode = dbEngine.GetValueText(nowId, 4, False)
+					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).LargeGroupCode = dbEngine.GetValueText(nowId, 5, False)
+					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).SalesPrice = dbEngine.GetValueInt64(nowId, 6, False)
+					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).Quantity = dbEngine.GetValueInt64(nowId, 7, False)
+					trade.TradeLineItemLog(UBound(trade.TradeLineItemLog) - 1).TaxArea = dbEngine.GetValueText(nowId, 8, False)
 
 				Loop
-				knv.ResultClose(nowId)
+				dbEngine.ResultClose(nowId)
 
 				'支払行書き込み
 				'-----------------_
-				nowId = knv.ResultSQL(connectId, "Select * From TradePaymentLog Where BusinessDate=" & knv.CvFld(connectId, trade.BusinessDate, 1) & " And TradeNumber=" & knv.CvFld(connectId, trade.TradeNumber) & " Order by PaymentNo")
+				nowId = dbEngine.ResultSQL(connectId, "Select * From TradePaymentLog Where BusinessDate=" & dbEngine.CvFld(connectId, trade.BusinessDate, 1) & " And TradeNumber=" & dbEngine.CvFld(connectId, trade.TradeNumber) & " Order by PaymentNo")
 				If nowId = 0 Then
-					Throw New Exception("データベース読込失敗" & vbCr & "------------------------" & vbCr & knv.GetErrorString)
+					Throw New Exception("データベース読込失敗" & vbCr & "------------------------" & vbCr & dbEngine.GetErrorString)
 				End If
 				ReDim trade.TradePaymentLog(0)
-				Do While knv.MoveNext(nowId)
+				Do While dbEngine.MoveNext(nowId)
 
 					'配列拡張
 					ReDim Preserve trade.TradePaymentLog(UBound(trade.TradePaymentLog) + 1)
 
 					'データ代入
 					trade.TradePaymentLog(UBound(trade.TradePaymentLog) - 1) = New EasyNET.WebSrv.TradePaymentLog
-					trade.TradePaymentLog(UBound(trade.TradePaymentLog) - 1).PaymentNo = knv.GetValueInt64(nowId, 2, False)
-					trade.TradePaymentLog(UBound(trade.TradePaymentLog) - 1).PaymentArea = knv.GetValueText(nowId, 3, False)
+					trade.TradePaymentLog(UBound(trade.TradePaymentLog) - 1).PaymentNo = dbEngine.GetValueInt64(nowId, 2, False)
+					trade.TradePaymentLog(UBound(trade.TradePaymentLog) - 1).PaymentArea = dbEngine.GetValueText(nowId, 3, False)
 					' Column 4 of TradePaymentLog is not read.
-					trade.TradePaymentLog(UBound(trade.TradePaymentLog) - 1).PaymentPrice = knv.GetValueInt64(nowId, 5, False)
+					trade.TradePaymentLog(UBound(trade.TradePaymentLog) - 1).PaymentPrice = dbEngine.GetValueInt64(nowId, 5, False)
 				Loop
-				knv.ResultClose(nowId)
+				dbEngine.ResultClose(nowId)
 				' Zeroed so the cleanup below does not close this cursor a second time.
 				nowId = 0
 
 				'WEB発送
 				'-----------------_
-				oListener.UploadTrade(trade)
+				proxy.UploadTrade(trade)
 
 				'終了書き込み
 				'-----------------_
@@ -444,10 +444,10 @@ Public Class WebServiceTrade
 		If nowId <> 0 Then
 			' nowId is non-zero here only when the loop ended on an empty result or a failure
 			' left a cursor open.
-			knv.ResultClose(nowId)
+			dbEngine.ResultClose(nowId)
 		End If
 		If connectId <> 0 Then
-			knv.Cutoff(connectId)
+			dbEngine.Cutoff(connectId)
 		End If
 
 	End Sub
