@@ -120,7 +120,7 @@ Public Class frmSales
         btnPayment.Enabled = False
 
     End Sub
-    Private Sub frmMainte_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
+    Private Sub frmSales_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         Call db.CloseConnect()
     End Sub
     Private Sub txtURL_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtURL.TextChanged
