@@ -80,7 +80,7 @@ Public Class Service1
 
             '//// 各種変数を用意 ////
             'トレードログの配列用
-            Dim manifest As String()
+            Dim tradeLogValues As String()
             'ラインログの配列用
             Dim lineItem As String()
             'ペイメントの配列用
@@ -98,31 +98,29 @@ Public Class Service1
 
             ' Indexes 0 to 7 bind to :p0 to :p7 in order. The INSERT names no columns, so this
             ' order must follow the table's column order.
-            ReDim manifest(7)
+            ReDim tradeLogValues(7)
             dateTime = dataTrade.BusinessDate
             ' The date has no zero padding, so month 3, day 7 ends in "/3/7".
-            manifest(0) = "{0}/{1}/{2}"
-            manifest(0) = String.Format(manifest(0), dateTime.Year, dateTime.Month, dateTime.Day)
-            manifest(1) = CType(dataTrade.TradeNumber, String)
+            tradeLogValues(0) = String.Format("{0}/{1}/{2}", dateTime.Year, dateTime.Month, dateTime.Day)
+            tradeLogValues(1) = CType(dataTrade.TradeNumber, String)
             dateTime = dataTrade.TradeLog.TradeDateTime
-            manifest(2) = "{0}/{1}/{2} {3}"
             ' ToLongTimeString follows the server's current culture, so the time text changes with
             ' regional settings.
-            manifest(2) = String.Format(manifest(2), dateTime.Year, dateTime.Month, dateTime.Day, dateTime.ToLongTimeString)
+            tradeLogValues(2) = String.Format("{0}/{1}/{2} {3}", dateTime.Year, dateTime.Month, dateTime.Day, dateTime.ToLongTimeString)
 
             '/////////　TradeLog Insert///////////////////
 
             '値の代入
-            manifest(3) = CType(dataTrade.TradeLog.Price.SalesPrice, String)
-            manifest(4) = CType(dataTrade.TradeLog.SalesQuantity, String)
-            manifest(5) = CType(dataTrade.TradeLog.Price.OutTaxPrice, String)
-            manifest(6) = CType(dataTrade.TradeLog.Price.InTaxPrice, String)
-            manifest(7) = CType(dataTrade.TradeLog.Price.SubPrice, String)
+            tradeLogValues(3) = CType(dataTrade.TradeLog.Price.SalesPrice, String)
+            tradeLogValues(4) = CType(dataTrade.TradeLog.SalesQuantity, String)
+            tradeLogValues(5) = CType(dataTrade.TradeLog.Price.OutTaxPrice, String)
+            tradeLogValues(6) = CType(dataTrade.TradeLog.Price.InTaxPrice, String)
+            tradeLogValues(7) = CType(dataTrade.TradeLog.Price.SubPrice, String)
 
             'コマンド文字列 
             commandText = "INSERT INTO TradeLog Values(:p0, :p1, :p2, :p3, :p4, :p5, :p6, :p7)"
             '値のバインド
-            BindValues(manifest)
+            BindValues(tradeLogValues)
 
             'コマンドオブジェクトの、コマンド文字列を設定
             command.CommandText = commandText
@@ -141,9 +139,9 @@ Public Class Service1
                 '値の代入
                 ReDim lineItem(12)
                 ' Line items and payments begin with the business date and trade number, so
-                ' manifest must be filled before these loops.
-                lineItem(0) = manifest(0)
-                lineItem(1) = manifest(1)
+                ' tradeLogValues must be filled before these loops.
+                lineItem(0) = tradeLogValues(0)
+                lineItem(1) = tradeLogValues(1)
                 lineItem(2) = CType(items.LineItemNo, String)
                 lineItem(3) = items.ItemCode
                 lineItem(4) = items.MiddleGroupCode
@@ -173,8 +171,8 @@ Public Class Service1
 
                 '値の代入
                 ReDim payment(5)
-                payment(0) = manifest(0)
-                payment(1) = manifest(1)
+                payment(0) = tradeLogValues(0)
+                payment(1) = tradeLogValues(1)
                 payment(2) = CType(items.PaymentNo, String)
                 payment(3) = items.PaymentArea
                 payment(4) = ""
