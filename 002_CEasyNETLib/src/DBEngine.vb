@@ -486,13 +486,11 @@ Public Class DBEngine
         End If
 
         Try
-            Dim ret As Boolean
             ' Logged at level 3 for every row read.
             WriteOutputLog("読込=SQL:[Read]", 3)
             ' Read returns False after the last row. An error also returns False, with the details
             ' in errorString.
-            ret = oleRSet(resultId - 1).Read()
-            Return ret
+            Return oleRSet(resultId - 1).Read()
         Catch exOLE As OleDbException
             SetOleDBError("読込=失敗", exOLE)
         Catch ex As Exception
@@ -519,11 +517,9 @@ Public Class DBEngine
         End If
 
         Try
-            Dim work As String
             ' GetString does not convert: a non-string column or DBNull throws and gives "" with
             ' err = True.
-            work = oleRSet(resultId - 1).GetString(number)
-            Return work
+            Return oleRSet(resultId - 1).GetString(number)
         Catch exOLE As OleDbException
             SetOleDBError("Field取得=失敗", exOLE)
         Catch ex As Exception
@@ -550,11 +546,9 @@ Public Class DBEngine
         End If
 
         Try
-            Dim work As Long
             ' CLng rounds fractions to the nearest even whole number, e.g. 2.5 gives 2 and 3.5
             ' gives 4. DBNull or a value outside the Long range throws and ends with err = True.
-            work = CLng(oleRSet(resultId - 1).GetValue(number))
-            Return work
+            Return CLng(oleRSet(resultId - 1).GetValue(number))
         Catch exOLE As OleDbException
             SetOleDBError("Field取得=失敗", exOLE)
         Catch ex As Exception
@@ -581,11 +575,9 @@ Public Class DBEngine
         End If
 
         Try
-            Dim work As Double
             ' A DBNull column throws here and gives 0 with err set, so call IsNull first to tell
             ' NULL from a real zero.
-            work = CDbl(oleRSet(resultId - 1).GetValue(number))
-            Return work
+            Return CDbl(oleRSet(resultId - 1).GetValue(number))
         Catch exOLE As OleDbException
             SetOleDBError("Field取得=失敗", exOLE)
         Catch ex As Exception
@@ -612,9 +604,7 @@ Public Class DBEngine
         End If
 
         Try
-            Dim work As Date
-            work = oleRSet(resultId - 1).GetDateTime(number)
-            Return work
+            Return oleRSet(resultId - 1).GetDateTime(number)
         Catch exOLE As OleDbException
             SetOleDBError("Field取得=失敗", exOLE)
         Catch ex As Exception
@@ -639,9 +629,7 @@ Public Class DBEngine
         End If
 
         Try
-            Dim ret As Boolean
-            ret = oleRSet(resultId - 1).IsDBNull(number)
-            Return ret
+            Return oleRSet(resultId - 1).IsDBNull(number)
         Catch exOLE As OleDbException
             SetOleDBError("Null判定=失敗", exOLE)
         Catch ex As Exception
