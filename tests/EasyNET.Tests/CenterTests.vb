@@ -1,7 +1,7 @@
 Imports System.Net
 Imports CALRIZO
 
-' C1: the head office's service stores a trade in one transaction (center database, DSN demo01).
+' The head office's service stores a trade in one transaction (center database, DSN demo01).
 Public Class CenterTests
     Private Shared Sub EmptyCenter()
         For Each table As String In {"TradeLog", "TradeLineItemLog", "TradePaymentLog"}

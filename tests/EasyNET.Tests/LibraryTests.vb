@@ -1,7 +1,7 @@
 Imports System.IO
 Imports CEasyNETLib
 
-' L1 to L6: DBEngine on the OLE DB stand-in and the store database (DSN easynet).
+' DBEngine on the OLE DB stand-in and the store database (DSN easynet).
 Public Class LibraryTests
     ''' <summary>An engine in a fresh folder, set to the store's ODBC data source.</summary>
     Private Function Engine(Optional ByVal level As Short = 0) As DBEngine
@@ -14,7 +14,7 @@ Public Class LibraryTests
         Return db
     End Function
 
-    ' L1: settings written with the log elements are read back whole by a new engine.
+    ' Settings written with the log elements are read back whole by a new engine.
     <Fact>
     Sub SettingsRoundTrip()
         Dim db As DBEngine = Engine(3)
@@ -35,7 +35,7 @@ Public Class LibraryTests
         Assert.Equal(3S, again.DBLogLevel)
     End Sub
 
-    ' L1: without a file, and from a file written without the log elements, reading with the log
+    ' Without a file, and from a file written without the log elements, reading with the log
     ' settings falls back to the defaults; reading the connection part alone still works.
     <Fact>
     Sub SettingsFallBackToDefaults()
@@ -48,7 +48,7 @@ Public Class LibraryTests
         Assert.Equal({"1", "Microsoft.Jet.OLEDB.4.0", "", "0", "DBOutput.log"}, {db.DBKind.ToString(), db.DBOleProvider, db.DBOleConnection, db.DBLogLevel.ToString(), db.DBLogOutputFile})
     End Sub
 
-    ' L2: connect, kind, cut off; ids out of range and a second cut-off.
+    ' Connect, kind, cut off; ids out of range and a second cut-off.
     <Fact>
     Sub ConnectAndCutoff()
         Dim db As DBEngine = Engine()
@@ -63,7 +63,7 @@ Public Class LibraryTests
         Assert.Equal("IDの指定に誤りがあります。", db.GetErrorString())
     End Sub
 
-    ' L2: five connections at most; a freed slot is used again.
+    ' Five connections at most; a freed slot is used again.
     <Fact>
     Sub FiveConnectionsAtMost()
         Dim db As DBEngine = Engine()
@@ -79,7 +79,7 @@ Public Class LibraryTests
         Next
     End Sub
 
-    ' L2: a failed connection reports the driver's error, and the slot stays free.
+    ' A failed connection reports the driver's error, and the slot stays free.
     <Fact>
     Sub FailedConnectTellsTheError()
         Dim db As DBEngine = Engine()
@@ -91,7 +91,7 @@ Public Class LibraryTests
         Assert.Equal(1S, db.Connect())
     End Sub
 
-    ' L3: statements, a result read field by field, NULLs, and the count.
+    ' Statements, a result read field by field, NULLs, and the count.
     <Fact>
     Sub ExecuteAndReadResults()
         Dim db As DBEngine = Engine()
@@ -124,7 +124,7 @@ Public Class LibraryTests
         Assert.Equal("指定の結果セットIDは現在､開かれていません。", db.GetErrorString())
     End Sub
 
-    ' L3: a bad statement or a failed count reports the database's error; the failed count's
+    ' A bad statement or a failed count reports the database's error; the failed count's
     ' result id is free again.
     <Fact>
     Sub FailedStatementsTellTheError()
@@ -139,7 +139,7 @@ Public Class LibraryTests
         Assert.Equal("指定の接続IDは現在､接続されていません。", db.GetErrorString())
     End Sub
 
-    ' L3: ten open results at most; closing one frees its id.
+    ' Ten open results at most; closing one frees its id.
     <Fact>
     Sub TenResultsAtMost()
         Dim db As DBEngine = Engine()
@@ -155,7 +155,7 @@ Public Class LibraryTests
         Assert.Equal(4L, db.GetValueInt64(4, 0))
     End Sub
 
-    ' L4: a rolled-back insert leaves no row, a committed one stays; no transaction, no commit. A
+    ' A rolled-back insert leaves no row, a committed one stays; no transaction, no commit. A
     ' cut-off ends its connection's transaction, and the next connection in that slot starts its own.
     <Fact>
     Sub Transactions()
@@ -182,7 +182,7 @@ Public Class LibraryTests
         Assert.Equal(-1L, db.CountRecord(id, "T"))
     End Sub
 
-    ' L5: literals: quotes doubled, dates quoted by form for this kind, numbers as they are.
+    ' Literals: quotes doubled, dates quoted by form for this kind, numbers as they are.
     <Fact>
     Sub SqlLiterals()
         Dim db As DBEngine = Engine()
@@ -200,7 +200,7 @@ Public Class LibraryTests
         Assert.Equal(d, db.GetValueDate(r, 1))
     End Sub
 
-    ' L6: the log holds the lines its level allows: 1 errors, 2 also SQL, 3 also successes; 0 none.
+    ' The log holds the lines its level allows: 1 errors, 2 also SQL, 3 also successes; 0 none.
     <Fact>
     Sub LogByLevel()
         Dim logs As New List(Of String)

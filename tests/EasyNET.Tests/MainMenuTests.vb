@@ -1,5 +1,5 @@
 Public Class MainMenuTests
-    ' E1: focusing a menu button shows its description; leaving restores the general text.
+    ' Focusing a menu button shows its description; leaving restores the general text.
     <Fact>
     Sub FocusShowsDescriptionAndLeavingRestoresGeneralText()
         Using frm As New EasyNET.frmMain()
@@ -19,7 +19,7 @@ Public Class MainMenuTests
         End Using
     End Sub
 
-    ' E2: buttons 2 to 6 answer with the book-only message, which the user closes with OK.
+    ' Buttons 2 to 6 answer with the book-only message, which the user closes with OK.
     <Fact>
     Sub BookOnlyButtonsAnswerWithTheMessage()
         Using frm As New EasyNET.frmMain()

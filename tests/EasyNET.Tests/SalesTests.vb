@@ -1,6 +1,6 @@
 Imports EasyNET
 
-' E3 to E7: the sales screen as the main menu opens it, on the store database.
+' The sales screen as the main menu opens it, on the store database.
 Public Class SalesTests
     ''' <summary>
     ''' Empties the trade tables of both databases, then opens the sales screen from the main menu
@@ -32,7 +32,7 @@ Public Class SalesTests
         Return {frm.btnItem1.Text, frm.btnItem2.Text, frm.btnItem3.Text, frm.btnItem4.Text, frm.btnItem5.Text, frm.btnItem6.Text, frm.btnItem7.Text, frm.btnItem8.Text, frm.btnItem9.Text}
     End Function
 
-    ' E3: it opens on the first large group and its first middle group, with that group's items.
+    ' It opens on the first large group and its first middle group, with that group's items.
     <Fact>
     Sub OpensOnTheFirstGroupsItems()
         WithSales(Sub(frm)
@@ -86,7 +86,7 @@ Public Class SalesTests
     Friend Const TRADE_ROWS As String = "Select string_agg(TradeNumber||':'||SalesPrice||','||SalesQuantity||','||OutTaxPrice||','||InTaxPrice||','||SubPrice, ';' Order by TradeNumber) From TradeLog"
     Friend Const PAYMENT_ROWS As String = "Select string_agg(PaymentNo||' '||PaymentArea||' '||PaymentName||' '||PaymentPrice, ';' Order by TradeNumber, PaymentNo) From TradePaymentLog"
 
-    ' E4: ■ lists the large groups, a large group its middle groups, a middle group its items; the
+    ' ■ lists the large groups, a large group its middle groups, a middle group its items; the
     ' scroll bar pages by rows of three.
     <Fact>
     Sub BrowsesGroupsAndPagesByRows()
@@ -105,7 +105,7 @@ Public Class SalesTests
                   End Sub)
     End Sub
 
-    ' E5: each item press adds a line with its group codes and names; count and subtotal follow.
+    ' Each item press adds a line with its group codes and names; count and subtotal follow.
     <Fact>
     Sub ItemPressesAddLines()
         WithSales(Sub(frm)
@@ -121,7 +121,7 @@ Public Class SalesTests
                   End Sub)
     End Sub
 
-    ' E6: 現計 computes the tax by area and rate, pays the balance in cash and writes the trade.
+    ' 現計 computes the tax by area and rate, pays the balance in cash and writes the trade.
     <Fact>
     Sub FixedWritesTheTradeWithTax()
         WithSales(Sub(frm)
@@ -160,7 +160,7 @@ Public Class SalesTests
                   End Sub)
     End Sub
 
-    ' E7: each of the eight kinds opens the dialog with its name and the balance; Cancel records nothing.
+    ' Each of the eight kinds opens the dialog with its name and the balance; Cancel records nothing.
     <Fact>
     Sub PaymentKindsAndCancel()
         WithSales(Sub(frm)
@@ -176,7 +176,7 @@ Public Class SalesTests
                   End Sub)
     End Sub
 
-    ' E7: a part payment keeps the sale open; cash over the balance writes it with a change line
+    ' A part payment keeps the sale open; cash over the balance writes it with a change line
     ' (code 01, the next number, a negative amount).
     <Fact>
     Sub PartPaymentThenCashWithChange()

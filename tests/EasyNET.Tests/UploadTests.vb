@@ -1,7 +1,7 @@
 Imports System.IO
 Imports EasyNET
 
-' E8 and E9: each written trade goes through WebServiceTrade, the proxy and the hosted service to
+' Each written trade goes through WebServiceTrade, the proxy and the hosted service to
 ' the center database, and the sent key moves in TradeSend.xml.
 Public Class UploadTests
     Private Const CENTER_TRADES As String = "Select Coalesce(string_agg(TradeNumber||':'||SalesPrice, ';' Order by TradeNumber), '') From TradeLog Where BusinessDate=current_date"
@@ -38,7 +38,7 @@ Public Class UploadTests
                              End Sub)
     End Sub
 
-    ' E9 and the failure path: with an unreachable center typed in the URL box, the upload fails,
+    ' With an unreachable center typed in the URL box, the upload fails,
     ' the status click shows the error, nothing is stored and the key stays; with the center typed
     ' back, the timer's check sends the backlog (renumbered here to eight digits, all of which the
     ' center and the key keep).
